@@ -151,7 +151,7 @@ Public Class ValtaLin
             Skeleton = "A UNIT OF VALTALIN INDIA PVT LTD" + Chr(27) + ("H")
             sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
 
-            BillPrintHelper.GetForwardFeedLen(Con, Print_StoreCode)
+            ForwardFeedLen = BillPrintHelper.GetForwardFeedLen(Con, Print_StoreCode)
 
             Skeleton = BillPrintHelper.GetBillHeaderMessage1(storeID, Con)
             If Skeleton <> "" Then
@@ -254,6 +254,7 @@ Public Class ValtaLin
                 ' Expiry must have three "/" parts. The second part and the last two characters of
                 ' the third are kept, so "15/08/2014" prints as "08/14". With fewer parts this
                 ' throws and the print fails.
+                expire = ""
                 If BillDetailNode.Attributes("ExpiryDate").Value <> "" Then
                     expire = BillDetailNode.Attributes("ExpiryDate").Value
                     temp = expire.Split("/")
