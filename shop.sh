@@ -31,6 +31,35 @@ case "${1:-}" in
 test)
     prepare
     dotnet test tests/Fennoren.Tests ;;
+start)
+    prepare mono-fastcgi-server4 nginx-light
+    mkdir -p run
+    cat > run/nginx.conf <<CONF
+pid $PWD/run/nginx.pid;
+error_log $PWD/run/nginx.log;
+events {}
+http {
+    access_log off;
+    server {
+        listen 127.0.0.1:8080;
+        root $PWD/src;
+        location / {
+            fastcgi_pass 127.0.0.1:9000;
+            include /etc/nginx/fastcgi_params;
+            fastcgi_param SCRIPT_FILENAME \$document_root\$fastcgi_script_name;
+            fastcgi_param PATH_INFO "";
+        }
+    }
+}
+CONF
+    # The bill file lands in run/, the FastCGI server's working folder.
+    (cd run; PATH="$PWD/../stubs:$PATH" nohup fastcgi-mono-server4 /applications=/:"$PWD/../src" \
+        /socket=tcp:127.0.0.1:9000 > fastcgi.log 2>&1 & echo $! > fastcgi.pid)
+    nginx -c "$PWD/run/nginx.conf"
+    echo "Serving http://127.0.0.1:8080/Default.aspx; stop it with $0 stop" ;;
+stop)
+    nginx -c "$PWD/run/nginx.conf" -s stop || true
+    kill "$(cat run/fastcgi.pid)" || true ;;
 *)
     echo "usage: $0 test|start|stop" >&2; exit 2 ;;
 esac
