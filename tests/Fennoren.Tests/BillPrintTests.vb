@@ -25,12 +25,17 @@ Public Class BillPrintTests
         Return Result
     End Function
 
-    ' Runs SQL against the sample shop, to change a row for one test and put it back.
-    Private Shared Sub Execute(ByVal Sql As String)
+    ' Runs SQL with Value as @Value against the sample shop, to change a row for one test and put it
+    ' back.
+    Private Shared Sub Execute(ByVal Sql As String, ByVal Value As Object)
         Using Con As System.Data.Common.DbConnection = Fennoren.Web.Help.Helper.GetConnection()
             Con.Open()
             Dim Cmd As System.Data.Common.DbCommand = Con.CreateCommand()
             Cmd.CommandText = Sql
+            Dim Param As System.Data.Common.DbParameter = Cmd.CreateParameter()
+            Param.ParameterName = "Value"
+            Param.Value = Value
+            Cmd.Parameters.Add(Param)
             Cmd.ExecuteNonQuery()
         End Using
     End Sub
@@ -52,13 +57,13 @@ Public Class BillPrintTests
 
     <Fact>
     Public Sub TransID2IsTitledSalesReturn()
-        Execute("UPDATE SaleInfo SET TransID = 2")
+        Execute("UPDATE SaleInfo SET TransID = @Value", 2)
         Try
             Dim Text As String = Nothing
             Assert.Equal("1", PrintBill(1, Text))
             Assert.Contains("Sales Return".PadLeft(45), Text.Split(ControlChars.Lf))
         Finally
-            Execute("UPDATE SaleInfo SET TransID = 1")
+            Execute("UPDATE SaleInfo SET TransID = @Value", 1)
         End Try
     End Sub
 
@@ -73,13 +78,13 @@ Public Class BillPrintTests
     <InlineData("2", 78)>
     <InlineData("0", 0)>
     Public Sub SignatureIsAligned(ByVal Alignment As String, ByVal Width As Integer)
-        Execute("UPDATE Option4Store SET ParameterValue = '" & Alignment & "' WHERE ParameterKey = 'SignatureAlignment'")
+        Execute("UPDATE Option4Store SET ParameterValue = @Value WHERE ParameterKey = 'SignatureAlignment'", Alignment)
         Try
             Dim Text As String = Nothing
             Assert.Equal("1", PrintBill(1, Text))
             Assert.Contains("For Valtalin Pharmacy".PadLeft(Width), Text.Split(ControlChars.Lf))
         Finally
-            Execute("UPDATE Option4Store SET ParameterValue = '2' WHERE ParameterKey = 'SignatureAlignment'")
+            Execute("UPDATE Option4Store SET ParameterValue = @Value WHERE ParameterKey = 'SignatureAlignment'", "2")
         End Try
     End Sub
 End Class
