@@ -15,7 +15,8 @@ install() {
 
 prepare() {
     install mono-devel postgresql "$@"
-    pg_ctlcluster 15 main status >/dev/null || pg_ctlcluster 15 main start
+    # A server left from an earlier run may still be shutting down: wait for it, then start anew.
+    for _ in $(seq 30); do pg_isready -q && break; pg_ctlcluster 15 main start || sleep 1; done
     runuser -u postgres -- psql -q -v ON_ERROR_STOP=1 <<'SQL'
 DROP DATABASE IF EXISTS shopaid;
 DROP ROLE IF EXISTS shopaid;
