@@ -57,8 +57,9 @@ CREATE TABLE OptionParameter (
     ParameterValue varchar(200)
 );
 
--- A store's print settings: BillHeaderMessage1 to 3, BillItemHeader, BillFooterMessage1 to 3,
--- SignatureText, SignatureAlignment ("1" centred, "2" right) and ForwardFeedLen.
+-- A store's print settings: BillHeaderMessage1 to 3, BillItemHeader, BillItemFooter,
+-- BillFooterMessage1 to 3, SignatureText, SignatureAlignment ("1" centred, "2" right) and
+-- ForwardFeedLen.
 CREATE TABLE Option4Store (
     StoreCode integer NOT NULL,
     ParameterKey varchar(50) NOT NULL,

@@ -55,6 +55,16 @@ Public Class BillPrintTests
         Assert.EndsWith("Thank you. Get well soon." & ControlChars.Lf & vbCrLf & vbCrLf & vbCrLf, Text)
     End Sub
 
+    ' PostgreSQL takes at most 100 connections, so prints that leave theirs open fail before the
+    ' hundredth.
+    <Fact>
+    Public Sub PrintsAHundredBillsInARow()
+        Dim Text As String = Nothing
+        For I As Integer = 1 To 100
+            Assert.Equal("1", PrintBill(1, Text))
+        Next
+    End Sub
+
     <Fact>
     Public Sub TransID2IsTitledSalesReturn()
         Execute("UPDATE SaleInfo SET TransID = @Value", 2)

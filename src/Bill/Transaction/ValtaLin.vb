@@ -287,7 +287,7 @@ Public Class ValtaLin
                 LineBuilder1.Remove(0, LineBuilder1.Length)
             Next
 
-            Skeleton = BillPrintHelper.GetBillFooterMessage1(storeID, Con)
+            Skeleton = BillPrintHelper.GetBillItemFooter(storeID, Con)
             If Skeleton <> "" Then
 
                 sw.WriteLine(Skeleton)
@@ -357,6 +357,11 @@ Public Class ValtaLin
 
         Catch ex As Exception
             PrintResult = ex.Message
+        Finally
+            ' A failed print releases the file and the connection too.
+            If sw IsNot Nothing Then sw.Close()
+            If fs IsNot Nothing Then fs.Close()
+            If Con IsNot Nothing Then Con.Close()
         End Try
 
         Return PrintResult

@@ -71,6 +71,10 @@ Public Class BillPrintHelper
         Return GetOption4Store(StoreCode, "BillItemHeader", Con)
     End Function
 
+    Public Shared Function GetBillItemFooter(ByVal StoreCode As Integer, ByVal Con As System.Data.Common.DbConnection) As String
+        Return GetOption4Store(StoreCode, "BillItemFooter", Con)
+    End Function
+
     Public Shared Function GetBillFooterMessage1(ByVal StoreCode As Integer, ByVal Con As System.Data.Common.DbConnection) As String
         Return GetOption4Store(StoreCode, "BillFooterMessage1", Con)
     End Function
