@@ -358,7 +358,7 @@ Public Class ValtaLin
         Catch ex As Exception
             PrintResult = ex.Message
         Finally
-            ' A failed print releases the file and the connection too.
+            ' Every print, a failed one too, releases its file and its connection.
             If sw IsNot Nothing Then sw.Close()
             If fs IsNot Nothing Then fs.Close()
             If Con IsNot Nothing Then Con.Close()
