@@ -41,8 +41,8 @@ Public Class ValtaLin
         Dim Location As String
 
         Dim BillNo As String
-        Dim Skeleton As String
-        Dim Font1 As String
+        Dim TextLine As String
+        Dim ColumnHeader As String
         Dim expire As String = ""
         Dim temp() As String
         Dim sw As StreamWriter
@@ -57,22 +57,22 @@ Public Class ValtaLin
         Dim BillDetailNodeList As XmlNodeList
         Dim BillDetailNode As XmlNode
         Dim ParamTable As Hashtable
-        Dim NoofLines As Integer
+        Dim PageWidth As Integer
         Dim OPM As OptionParameter
         Dim i As Integer
         Dim SaleDetailsInfo As SaleInfo
         Dim LineBuilder1 As StringBuilder
         Dim Result As String
-        Dim xDistSum As XmlDocument
+        Dim StoreDetailsXmlDoc As XmlDocument
         Dim SNode As XmlNode
         Dim PrintResult As String = "1"
 
         ContractInfo = ""
         Dim PosData As New XmlDocument
 
-        Skeleton = ""
+        TextLine = ""
         ' Page width in characters. Every centred line below is placed against this width.
-        NoofLines = 78
+        PageWidth = 78
         Location = ""
 
 
@@ -139,32 +139,32 @@ Public Class ValtaLin
             '--------------------------------------------------------------
             '                   Header Part Start here
             '--------------------------------------------------------------
-            Skeleton = Chr(27) + "G" + "VALTALIN - PHARMACY"
+            TextLine = Chr(27) + "G" + "VALTALIN - PHARMACY"
             ' Centring pads to half the width plus half the text length. The "/" gives a Double
             ' that is rounded when converted, so the 21-character title pads to 39 + 10.5 = 49.5,
             ' which rounds to 50. The two escape characters count towards the length even though
             ' they do not print.
-            sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
 
             ' This escape closes the one opened on the previous line, so both header lines sit
             ' between the two escapes.
-            Skeleton = "A UNIT OF VALTALIN INDIA PVT LTD" + Chr(27) + ("H")
-            sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            TextLine = "A UNIT OF VALTALIN INDIA PVT LTD" + Chr(27) + ("H")
+            sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
 
             ForwardFeedLen = BillPrintHelper.GetForwardFeedLen(Con, Print_StoreCode)
 
-            Skeleton = BillPrintHelper.GetBillHeaderMessage1(storeID, Con)
-            If Skeleton <> "" Then
-                sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            TextLine = BillPrintHelper.GetBillHeaderMessage1(storeID, Con)
+            If TextLine <> "" Then
+                sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
             Result = GetResult4StoredProcedure("ssp_GetStoreDetails4PrintOut", Print_StoreCode)
             ' The procedure returns XML on success. Any other text is treated as an error message
             ' and thrown.
             If Result.Contains("<StoreDetails>") Then
-                xDistSum = New XmlDocument()
-                xDistSum.LoadXml(Result)
-                SNode = xDistSum.DocumentElement.SelectSingleNode("//StoreDetails/Store")
+                StoreDetailsXmlDoc = New XmlDocument()
+                StoreDetailsXmlDoc.LoadXml(Result)
+                SNode = StoreDetailsXmlDoc.DocumentElement.SelectSingleNode("//StoreDetails/Store")
             Else
                 Throw New ApplicationException(Result & " - ssp_GetStoreDetails4PrintOut")
             End If
@@ -180,28 +180,28 @@ Public Class ValtaLin
             End If
             ' Left cuts the centred line back to the page width when the licence and tax numbers
             ' are long.
-            sw.WriteLine(Left(LineBuilder1.ToString().PadLeft(NoofLines / 2 + (LineBuilder1.ToString.Length / 2)), NoofLines))
+            sw.WriteLine(Left(LineBuilder1.ToString().PadLeft(PageWidth / 2 + (LineBuilder1.ToString.Length / 2)), PageWidth))
 
             If SNode.Attributes("LandLine").Value <> "" Then
                 ' The 12-character label is padded to end at column 39, so the number starts at
                 ' mid-page.
-                sw.WriteLine(" Phone No : ".PadLeft(NoofLines / 2) & SNode.Attributes("LandLine").Value)
+                sw.WriteLine(" Phone No : ".PadLeft(PageWidth / 2) & SNode.Attributes("LandLine").Value)
             End If
 
-            Skeleton = BillPrintHelper.GetBillHeaderMessage2(Print_StoreCode, Con)
-            If Skeleton <> "" Then
-                sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            TextLine = BillPrintHelper.GetBillHeaderMessage2(Print_StoreCode, Con)
+            If TextLine <> "" Then
+                sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
-            Skeleton = BillPrintHelper.GetBillHeaderMessage3(Print_StoreCode, Con)
-            If Skeleton <> "" Then
-                sw.WriteLine(Skeleton.PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            TextLine = BillPrintHelper.GetBillHeaderMessage3(Print_StoreCode, Con)
+            If TextLine <> "" Then
+                sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
             '-------------------------------------------------------------------------
             '      Bill Type
             '-------------------------------------------------------------------------
-            sw.WriteLine(Print_Type.PadLeft((NoofLines / 2) + (Print_Type.Length / 2)))
+            sw.WriteLine(Print_Type.PadLeft((PageWidth / 2) + (Print_Type.Length / 2)))
 
             ' The store name is cut to 15 characters, so "Store ID : " plus the name fills its
             ' 26-character field exactly.
@@ -225,24 +225,24 @@ Public Class ValtaLin
             sw.WriteLine("-------------------------------------------------------------------------------")
             ' With these widths the header and each item row both total 79 characters. A width
             ' changed here must also be changed in the item loop.
-            Font1 = Font1 & ("SNo ")
-            Font1 = Font1 & ("Product").PadRight(19) & " "
-            Font1 = Font1 & ("SLoc").PadRight(4) & " "
-            Font1 = Font1 & ("Mfr").PadRight(4) & " "
-            Font1 = Font1 & ("Sch").PadRight(3) & " "
-            Font1 = Font1 & ("Batch").PadRight(7) & " "
-            Font1 = Font1 & ("Exp").PadRight(6) & ""
-            Font1 = Font1 & ("MRP").PadLeft(7) & " "
-            Font1 = Font1 & ("Rate").PadLeft(7) & " "
-            Font1 = Font1 & ("Qty").PadLeft(3) & " "
-            Font1 = Font1 & ("Amount").PadLeft(7)
-            sw.WriteLine(Font1)
+            ColumnHeader = ColumnHeader & ("SNo ")
+            ColumnHeader = ColumnHeader & ("Product").PadRight(19) & " "
+            ColumnHeader = ColumnHeader & ("SLoc").PadRight(4) & " "
+            ColumnHeader = ColumnHeader & ("Mfr").PadRight(4) & " "
+            ColumnHeader = ColumnHeader & ("Sch").PadRight(3) & " "
+            ColumnHeader = ColumnHeader & ("Batch").PadRight(7) & " "
+            ColumnHeader = ColumnHeader & ("Exp").PadRight(6) & ""
+            ColumnHeader = ColumnHeader & ("MRP").PadLeft(7) & " "
+            ColumnHeader = ColumnHeader & ("Rate").PadLeft(7) & " "
+            ColumnHeader = ColumnHeader & ("Qty").PadLeft(3) & " "
+            ColumnHeader = ColumnHeader & ("Amount").PadLeft(7)
+            sw.WriteLine(ColumnHeader)
             sw.WriteLine("-------------------------------------------------------------------------------")
 
             sw.WriteLine()
-            Skeleton = BillPrintHelper.GetBillItemHeader(storeID, Con)
-            If Skeleton <> "" Then
-                sw.WriteLine(Skeleton)
+            TextLine = BillPrintHelper.GetBillItemHeader(storeID, Con)
+            If TextLine <> "" Then
+                sw.WriteLine(TextLine)
                 sw.WriteLine("")
             End If
 
@@ -287,10 +287,10 @@ Public Class ValtaLin
                 LineBuilder1.Remove(0, LineBuilder1.Length)
             Next
 
-            Skeleton = BillPrintHelper.GetBillItemFooter(storeID, Con)
-            If Skeleton <> "" Then
+            TextLine = BillPrintHelper.GetBillItemFooter(storeID, Con)
+            If TextLine <> "" Then
 
-                sw.WriteLine(Skeleton)
+                sw.WriteLine(TextLine)
             End If
 
 
@@ -302,18 +302,18 @@ Public Class ValtaLin
             sw.WriteLine("Disc. Amt : ".PadLeft(70) & DocMasterNode.Attributes("DiscountAmount").Value.PadLeft(9))
             sw.WriteLine(("Authorized Signature").PadRight(58) & "Net Amt   : " & DocMasterNode.Attributes("BillAmount").Value.PadLeft(9))
 
-            Skeleton = BillPrintHelper.GetSignatureText(storeID, Con)
+            TextLine = BillPrintHelper.GetSignatureText(storeID, Con)
 
-            If Skeleton <> "" Then
+            If TextLine <> "" Then
                 Dim SignatureAlignment As String = BillPrintHelper.GetSignatureAlignment(storeID, Con)
                 ' "1" centres the signature text and "2" right-aligns it to the page width. Any
                 ' other value leaves it at the left.
                 If SignatureAlignment = "1" Then
-                    sw.WriteLine(Skeleton.Trim().PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+                    sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
                 ElseIf SignatureAlignment = "2" Then
-                    sw.WriteLine(Skeleton.Trim().PadLeft(NoofLines))
+                    sw.WriteLine(TextLine.Trim().PadLeft(PageWidth))
                 Else
-                    sw.WriteLine(Skeleton.Trim())
+                    sw.WriteLine(TextLine.Trim())
                 End If
             End If
 
@@ -324,21 +324,21 @@ Public Class ValtaLin
             sw.WriteLine("      Refrigerated Items not returnable")
             sw.WriteLine("      Discount as per conditions framed from time to time")
 
-            Skeleton = BillPrintHelper.GetBillFooterMessage1(storeID, Con)
-            If Skeleton <> "" Then
+            TextLine = BillPrintHelper.GetBillFooterMessage1(storeID, Con)
+            If TextLine <> "" Then
 
-                sw.WriteLine(Skeleton.Trim().PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+                sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
-            Skeleton = BillPrintHelper.GetBillFooterMessage2(storeID, Con)
-            If Skeleton <> "" Then
+            TextLine = BillPrintHelper.GetBillFooterMessage2(storeID, Con)
+            If TextLine <> "" Then
 
-                sw.WriteLine(Skeleton.Trim().PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+                sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
-            Skeleton = BillPrintHelper.GetBillFooterMessage3(storeID, Con)
-            If Skeleton <> "" Then
-                sw.WriteLine(Skeleton.Trim().PadLeft((NoofLines / 2) + (Skeleton.Length / 2)))
+            TextLine = BillPrintHelper.GetBillFooterMessage3(storeID, Con)
+            If TextLine <> "" Then
+                sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
             ' Adds that many line breaks after the last text to advance the paper.
