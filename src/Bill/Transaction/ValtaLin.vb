@@ -46,7 +46,6 @@ Public Class ValtaLin
         Dim expire As String = ""
         Dim temp() As String
         Dim sw As StreamWriter
-        Dim storeID As String
         Dim fs As FileStream
         Dim fileName, ContractInfo As String
 
@@ -86,8 +85,6 @@ Public Class ValtaLin
             End If
 
             ParamTable = New Hashtable
-
-            storeID = Print_StoreCode
 
             Location = "Connection"
             Con = GetConnection()
@@ -153,7 +150,7 @@ Public Class ValtaLin
 
             ForwardFeedLen = BillPrintHelper.GetForwardFeedLen(Con, Print_StoreCode)
 
-            TextLine = BillPrintHelper.GetBillHeaderMessage1(storeID, Con)
+            TextLine = BillPrintHelper.GetBillHeaderMessage1(Print_StoreCode, Con)
             If TextLine <> "" Then
                 sw.WriteLine(TextLine.PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
@@ -240,7 +237,7 @@ Public Class ValtaLin
             sw.WriteLine("-------------------------------------------------------------------------------")
 
             sw.WriteLine()
-            TextLine = BillPrintHelper.GetBillItemHeader(storeID, Con)
+            TextLine = BillPrintHelper.GetBillItemHeader(Print_StoreCode, Con)
             If TextLine <> "" Then
                 sw.WriteLine(TextLine)
                 sw.WriteLine("")
@@ -287,7 +284,7 @@ Public Class ValtaLin
                 LineBuilder1.Remove(0, LineBuilder1.Length)
             Next
 
-            TextLine = BillPrintHelper.GetBillItemFooter(storeID, Con)
+            TextLine = BillPrintHelper.GetBillItemFooter(Print_StoreCode, Con)
             If TextLine <> "" Then
 
                 sw.WriteLine(TextLine)
@@ -302,10 +299,10 @@ Public Class ValtaLin
             sw.WriteLine("Disc. Amt : ".PadLeft(70) & DocMasterNode.Attributes("DiscountAmount").Value.PadLeft(9))
             sw.WriteLine(("Authorized Signature").PadRight(58) & "Net Amt   : " & DocMasterNode.Attributes("BillAmount").Value.PadLeft(9))
 
-            TextLine = BillPrintHelper.GetSignatureText(storeID, Con)
+            TextLine = BillPrintHelper.GetSignatureText(Print_StoreCode, Con)
 
             If TextLine <> "" Then
-                Dim SignatureAlignment As String = BillPrintHelper.GetSignatureAlignment(storeID, Con)
+                Dim SignatureAlignment As String = BillPrintHelper.GetSignatureAlignment(Print_StoreCode, Con)
                 ' "1" centres the signature text and "2" right-aligns it to the page width. Any
                 ' other value leaves it at the left.
                 If SignatureAlignment = "1" Then
@@ -324,19 +321,19 @@ Public Class ValtaLin
             sw.WriteLine("      Refrigerated Items not returnable")
             sw.WriteLine("      Discount as per conditions framed from time to time")
 
-            TextLine = BillPrintHelper.GetBillFooterMessage1(storeID, Con)
+            TextLine = BillPrintHelper.GetBillFooterMessage1(Print_StoreCode, Con)
             If TextLine <> "" Then
 
                 sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
-            TextLine = BillPrintHelper.GetBillFooterMessage2(storeID, Con)
+            TextLine = BillPrintHelper.GetBillFooterMessage2(Print_StoreCode, Con)
             If TextLine <> "" Then
 
                 sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
 
-            TextLine = BillPrintHelper.GetBillFooterMessage3(storeID, Con)
+            TextLine = BillPrintHelper.GetBillFooterMessage3(Print_StoreCode, Con)
             If TextLine <> "" Then
                 sw.WriteLine(TextLine.Trim().PadLeft((PageWidth / 2) + (TextLine.Length / 2)))
             End If
