@@ -47,7 +47,7 @@ Public Class ValtaLin
         Dim temp() As String
         Dim sw As StreamWriter
         Dim fs As FileStream
-        Dim fileName, ContractInfo As String
+        Dim fileName As String
 
         Dim xDoc As XmlDocument
         Dim BillHeaderXml, BillDetailsXml As String
@@ -65,9 +65,6 @@ Public Class ValtaLin
         Dim StoreDetailsXmlDoc As XmlDocument
         Dim SNode As XmlNode
         Dim PrintResult As String = "1"
-
-        ContractInfo = ""
-        Dim PosData As New XmlDocument
 
         TextLine = ""
         ' Page width in characters. Every centred line below is placed against this width.
