@@ -344,15 +344,11 @@ Public Class ValtaLin
                 sw.Write(FF)
             End If
 
-
-            ' Closing the writer flushes its buffered text before the stream is closed.
-            sw.Close()
-            fs.Close()
-
         Catch ex As Exception
             PrintResult = ex.Message
         Finally
-            ' Every print, a failed one too, releases its file and its connection.
+            ' Every print, a failed one too, releases its file and its connection. Closing the writer
+            ' flushes its buffered text before the stream is closed.
             If sw IsNot Nothing Then sw.Close()
             If fs IsNot Nothing Then fs.Close()
             If Con IsNot Nothing Then Con.Close()
